@@ -4,7 +4,7 @@ using System.IO;
 using Xunit;
 
 namespace GlobalizerCmd.Tests {
-    // Runs GlobalizerCmd as its users do: a process, in the folder it was built to or in a copy of it.
+    // Runs GlobalizerCmd as a process, in the folder it was built to or in a copy of it.
     public class ProgramTests {
         private static readonly string BuiltFolder = AppContext.BaseDirectory;
 
