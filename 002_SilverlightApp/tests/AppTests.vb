@@ -3,6 +3,7 @@ Imports System.IO
 Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports System.Windows.Browser
+Imports System.Windows.Controls
 Imports Xunit
 
 ' Starts a real App the way the plug-in does: it creates App, then starts it.
@@ -44,6 +45,12 @@ Public Class AppTests
             Assert.IsType(Of MainPage)(Start(cultureValue).RootVisual)
             Assert.Equal("de-DE", CultureInfo.CurrentUICulture.Name)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub MainPageShowsButtonTextFromResources()
+        Dim page As MainPage = Start(Nothing).RootVisual
+        Assert.Equal(Of Object)("Click me", DirectCast(page.LayoutRoot.Children.Single(), Button).Content)
     End Sub
 
     <Fact>

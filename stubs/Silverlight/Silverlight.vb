@@ -77,6 +77,39 @@ Namespace System.Windows
         End Sub
     End Class
 
+    ' Gives the resource under its key in the application's Resources.
+    Public Class StaticResource
+        Inherits MarkupExtension
+        Private ReadOnly key As Object
+
+        Public Sub New(key As Object)
+            Me.key = key
+        End Sub
+
+        Public Overrides Function ProvideValue(serviceProvider As IServiceProvider) As Object
+            Return Application.Current.Resources(key)
+        End Function
+    End Class
+
+    ' Gives the value at its dotted path from its Source, read once when the XAML loads.
+    Public Class Binding
+        Inherits MarkupExtension
+        Private ReadOnly path As String
+        Public Property Source As Object
+
+        Public Sub New(path As String)
+            Me.path = path
+        End Sub
+
+        Public Overrides Function ProvideValue(serviceProvider As IServiceProvider) As Object
+            Dim value = Source
+            For Each name In path.Split("."c)
+                value = CallByName(value, name, CallType.Get)
+            Next
+            Return value
+        End Function
+    End Class
+
     Public Class FrameworkElement
         Implements INameScope
         Private ReadOnly names As New Dictionary(Of String, Object)
