@@ -22,13 +22,13 @@ namespace GlobalizerCmd {
 
                 bool defaultBuildAction = true;
 
-                foreach (string allArgs in args) {
+                foreach (string arg in args) {
                     // Construct a command string to pass to Globalizer64.exe, surrounding
                     // each argument with quotes, in case it has spaces.
-                    argsString.AppendFormat("{0} ", QuoteArgument(allArgs));
+                    argsString.AppendFormat("{0} ", QuoteArgument(arg));
 
                     // Determine if /build default should be added.
-                    switch (allArgs.ToLower()) {
+                    switch (arg.ToLower()) {
                         case "/build":
                         case "/scan":
                         case "/?":
